@@ -3,7 +3,6 @@ Imports Sydadex.Base
 Imports Sydadex.DB.SqlServer
 Imports Sydadex.Shared
 Imports Sydadex.Shared.Log
-Imports System.Math
 Imports System.Xml.Serialization
 
 ''' <summary>
