@@ -123,15 +123,15 @@ Public Class TdsServer
         Dim Name = If(NameLength = &HFFFF, "sp_" & R.ReadUInt16(), Encoding.Unicode.GetString(R.ReadBytes(NameLength * 2)))
         R.ReadUInt16()
         Dim Names As New List(Of String), Statuses As New List(Of Byte), Types As New List(Of TdsType), Values As New List(Of Object)
-        While R.BaseStream.Position < R.BaseStream.Length
-            Names.Add(Encoding.Unicode.GetString(R.ReadBytes(R.ReadByte() * 2)))
-            Statuses.Add(R.ReadByte())
-            Dim Type As New TdsType
-            Values.Add(ReadValue(R, Type))
-            Types.Add(Type)
-        End While
         Dim Outcome As New Outcome, Vars As Dictionary(Of String, Object) = Nothing
         Try
+            While R.BaseStream.Position < R.BaseStream.Length
+                Names.Add(Encoding.Unicode.GetString(R.ReadBytes(R.ReadByte() * 2)))
+                Statuses.Add(R.ReadByte())
+                Dim Type As New TdsType
+                Values.Add(ReadValue(R, Type))
+                Types.Add(Type)
+            End While
             If Name = "sp_10" OrElse Name.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) Then
                 Vars = Enumerable.Range(2, Names.Count - 2).ToDictionary(Function(i) Names(i), Function(i) Values(i), StringComparer.OrdinalIgnoreCase)
                 Db.Execute(Database.Translate(CStr(Values(0))), Vars, Outcome)
