@@ -65,13 +65,16 @@ Namespace Global.Sydadex.DB.SqlServer
                                             Optional TimeOut As Integer = 30) As Integer
             Dim Command = NewCommand(StoredProc.Name, DBConn, TimeOut)
             Command.CommandType = CommandType.StoredProcedure
+            Dim TimeStampParam As SqlParameter = Nothing, IDParam As SqlParameter = Nothing
             For i As Integer = 0 To StoredProc.ParamNames.Length - 1
                 Dim Param = Command.Parameters.AddWithValue(StoredProc.ParamNames(i), If(StoredProc.ParamValues(i), DBNull.Value))
                 If IsField(Param, StoredProc.TimeStampFieldName) Then
                     Param.SqlDbType = SqlDbType.Timestamp
                     Param.Direction = ParameterDirection.InputOutput
+                    TimeStampParam = Param
                 ElseIf IsField(Param, StoredProc.IDFieldName) Then
                     Param.Direction = ParameterDirection.InputOutput
+                    IDParam = Param
                 End If
             Next
             Dim Status As New SqlParameter With {.Direction = ParameterDirection.ReturnValue, .SqlDbType = SqlDbType.Int}
@@ -79,10 +82,8 @@ Namespace Global.Sydadex.DB.SqlServer
 
             Command.ExecuteNonQuery()
 
-            For Each Param As SqlParameter In Command.Parameters
-                If IsField(Param, StoredProc.TimeStampFieldName) Then StoredProc.TimeStampFieldValue = Param.Value
-                If IsField(Param, StoredProc.IDFieldName) Then StoredProc.IDFieldValue = Param.Value
-            Next
+            If TimeStampParam IsNot Nothing Then StoredProc.TimeStampFieldValue = TimeStampParam.Value
+            If IDParam IsNot Nothing Then StoredProc.IDFieldValue = IDParam.Value
             Return If(ReturnValue = ReturnValueType.ReturnValue, CInt(Status.Value), 0)
         End Function
 

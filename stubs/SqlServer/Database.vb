@@ -138,6 +138,8 @@ Public Class Database
                 Do
                     If Reader.FieldCount = 0 Then Continue Do
                     Dim Result As New ResultSet
+                    ' A column with no declared type takes its type from the current row, so the
+                    ' first row is read before the types.
                     Dim HasRow = Reader.Read()
                     For i = 0 To Reader.FieldCount - 1
                         Result.Names.Add(Reader.GetName(i))

@@ -132,11 +132,15 @@ Public Class TdsServer
                 Values.Add(ReadValue(R, Type))
                 Types.Add(Type)
             End While
-            If Name = "sp_10" OrElse Name.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) Then
-                Vars = Enumerable.Range(2, Names.Count - 2).ToDictionary(Function(i) Names(i), Function(i) Values(i), StringComparer.OrdinalIgnoreCase)
+            ' sp_executesql's first two parameters are the statement and its parameter declarations.
+            Dim ExecuteSql = Name = "sp_10" OrElse Name.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase)
+            Dim First = If(ExecuteSql, 2, 0)
+            Dim Args = Enumerable.Range(First, Names.Count - First).ToDictionary(Function(i) Names(i), Function(i) Values(i), StringComparer.OrdinalIgnoreCase)
+            If ExecuteSql Then
+                Vars = Args
                 Db.Execute(Database.Translate(CStr(Values(0))), Vars, Outcome)
             Else
-                Vars = Db.CallProcedure(Name, Enumerable.Range(0, Names.Count).ToDictionary(Function(i) Names(i), Function(i) Values(i), StringComparer.OrdinalIgnoreCase), Outcome)
+                Vars = Db.CallProcedure(Name, Args, Outcome)
             End If
         Catch ex As Exception
             Outcome.Errors.Add(ex.Message)
