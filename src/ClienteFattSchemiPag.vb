@@ -68,7 +68,7 @@ Public Class ClienteFattSchemiPag : Inherits AnagBaseItemWithIntIDAndStrCode
 
     Dim SQL As String
     ' Doubling single quotes keeps a description that contains an apostrophe inside the SQL
-    ' string literal. The lookup trims, but a scheme created below keeps the text as given.
+    ' string literal. The lookup trims, and so does a scheme created below.
     SQL = String.Format("SELECT {0} FROM {1} WHERE {2} = '{3}'", "IDSchemaPagClienteFatt", Me.TABLENAME, "Descrizione", Descrizione.Replace("'", "''").Trim())
 
     Dim obj As Object = Me._MSSqlServer.ExecuteScalar(SQL, Me._DBConn)
@@ -82,7 +82,7 @@ Public Class ClienteFattSchemiPag : Inherits AnagBaseItemWithIntIDAndStrCode
         Dim Item As New ClienteFattSchemaPag
         With Item
           .SetDefault()
-          .Descrizione = Descrizione
+          .Descrizione = Descrizione.Trim()
         End With
         Me.AddItem(Item)
         ' AddItem has already written the new ID into Item.

@@ -101,7 +101,7 @@ Public Class FornPagamenti : Inherits AnagBaseItemWithInt64ID
                                          Item.CROBonifico, Item.DataValuta,
                                          Item.InfoAggiuntive, Item.Nota, Nothing, -1L}
     Me._MSSqlServer.ExecStoredProcedure(SPParams,  Me._DBConn, MSSqlServer.ReturnValueType.ReturnValue,  360)
-    Item.ID = CType(SPParams.IDFieldValue, Integer)
+    Item.ID = CType(SPParams.IDFieldValue, Long)
     Item.TimeStamp = SPParams.TimeStampFieldValue
     Log.WriteSPLog(Log.LevelType.Debug, Log.LoggerType.DB, "PagamentiForn AddItem", SPParams.ParamNames, SPParams.ParamValues)
   End Sub

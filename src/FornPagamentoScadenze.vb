@@ -100,20 +100,20 @@ Public Class FornPagamentoScadenze
                            viewFornitore_PagamentiScadenze.TimeStamp,
                            viewFornitore_PagamentiScadenze.IDPagamentoScadenzaForn}
 
-            ' Nothing and -1 only fill the TimeStamp and ID slots. Their real values are read back
-            ' after execution.
+            ' Nothing and -1L only fill the TimeStamp and Long ID slots. Their real values are read
+            ' back after execution.
             .ParamValues = {Item.IDPagamentoForn,
                             Item.IDScadenzaPagForn,
                             Item.Importo,
                             Nothing,
-                            -1}
+                            -1L}
         End With
 
         Me._MSSqlServer.ExecStoredProcedure(StoredProcedure, Me._DBConn, MSSqlServer.ReturnValueType.None)
 
         ' Written back through ByRef so that a later UpdItem or DelItem on the same variable
         ' carries the new ID and row version.
-        Item.ID = CInt(StoredProcedure.IDFieldValue)
+        Item.ID = CLng(StoredProcedure.IDFieldValue)
         Item.TimeStamp = StoredProcedure.TimeStampFieldValue
 
         Log.WriteSPLog(LevelType.Debug, LoggerType.Application, "FornPagamentoScadenze AddItem", StoredProcedure.ParamNames, StoredProcedure.ParamValues)

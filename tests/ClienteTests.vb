@@ -33,7 +33,7 @@ Public Class ClienteTests
         Assert.True(Created > 0)
         Assert.Equal(Created, Schemi.GetItemID("Rimessa diretta  ", True))
         Assert.Equal(Created, Schemi.GetItemID("RIMESSA DIRETTA", False))
-        Assert.Equal("Rimessa diretta  ", Schemi.GetItem(Created).Descrizione)
+        Assert.Equal("Rimessa diretta", Schemi.GetItem(Created).Descrizione)
     End Sub
 
     <Fact>
