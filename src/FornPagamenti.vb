@@ -83,7 +83,7 @@ Public Class FornPagamenti : Inherits AnagBaseItemWithInt64ID
       ' 40. A null or blank value gives an empty collection rather than Nothing.
       Dim IDsScadenzePagamento As String = rec("IDsScadenzePagamento").ToString.Trim
       fld.IDsScadenzePagamento = If(String.IsNullOrEmpty(IDsScadenzePagamento), New Collection(Of Long),
-                                    ArrayStringToCollectionLong(IDsScadenzePagamento.Split(CChar("|"))))
+                                    ArrayStringToCollectionLong(IDsScadenzePagamento.Split("|"c)))
     End If
     rec.Close()
     Return fld
