@@ -175,7 +175,7 @@ Public Class ClienteFattSchemiPag : Inherits AnagBaseItemWithIntIDAndStrCode
                                         "@TimeStampCol", "@IDSchemaPagClienteFatt"}
     ' The enum is sent as the decimal text of its Short value, so a member with value 3 goes as
     ' "3".
-    SPParams.ParamValues = New Object() {Item.Codice, Item.Descrizione, CShort(Item.CodTipoPagamento).ToString("D"),
+    SPParams.ParamValues = New Object() {Item.Codice, Item.Descrizione, Item.CodTipoPagamento.ToString("D"),
                                          Item.IDContoCorrente, Item.FLDefault, Item.FLDefaultEComm, Item.Nota,
                                          Nothing, -1}
     Me._MSSqlServer.ExecStoredProcedure(SPParams,  Me._DBConn, MSSqlServer.ReturnValueType.ReturnValue,  360)
@@ -189,7 +189,7 @@ Public Class ClienteFattSchemiPag : Inherits AnagBaseItemWithIntIDAndStrCode
     Dim SPParams As New MSSqlServer.SqlDBStoredProc("uspUpdSchemaPagClienteFatt", "@TimeStampCol")
     SPParams.ParamNames = New String() {"@IDSchemaPagClienteFatt", "@Codice", "@Descrizione", "@CodTipoPagamento", "@IDContoCorrente", "@FLDefault", "@FLDefaultEComm", "@Nota",
                                         "@OriginalTimeStampCol", "@TimeStampCol"}
-    SPParams.ParamValues = New Object() {Item.ID, Item.Codice, Item.Descrizione, CShort(Item.CodTipoPagamento).ToString("D"),
+    SPParams.ParamValues = New Object() {Item.ID, Item.Codice, Item.Descrizione, Item.CodTipoPagamento.ToString("D"),
                                          Item.IDContoCorrente, Item.FLDefault, Item.FLDefaultEComm, Item.Nota,
                                          Item.TimeStamp, Nothing}
     Me._MSSqlServer.ExecStoredProcedure(SPParams,  Me._DBConn, MSSqlServer.ReturnValueType.ReturnValue,  360)

@@ -97,7 +97,7 @@ Public Class FornPagamenti : Inherits AnagBaseItemWithInt64ID
                                         "@CROBonifico", "@DataValuta", "@InfoAggiuntive", "@Nota", "@TimeStampCol", "@IDPagamentoForn"}
     ' CodTipo is sent as the decimal text of its Short value, so a value of -1 goes as "-1". The
     ' trailing -1L fills the Long ID output parameter.
-    SPParams.ParamValues = New Object() {Item.IDFornitore, CShort(Item.CodTipo).ToString("D"), Item.Data, Item.IDContoCorrente, Item.NumeroAssegno,
+    SPParams.ParamValues = New Object() {Item.IDFornitore, Item.CodTipo.ToString("D"), Item.Data, Item.IDContoCorrente, Item.NumeroAssegno,
                                          Item.CROBonifico, Item.DataValuta,
                                          Item.InfoAggiuntive, Item.Nota, Nothing, -1L}
     Me._MSSqlServer.ExecStoredProcedure(SPParams,  Me._DBConn, MSSqlServer.ReturnValueType.ReturnValue,  360)
@@ -112,7 +112,7 @@ Public Class FornPagamenti : Inherits AnagBaseItemWithInt64ID
     SPParams.ParamNames = New String() {"@IDPagamentoForn", "@IDFornitore", "@CodTipo", "@Data", "@IDContoCorrente", "@NumeroAssegno",
                                         "@CROBonifico", "@DataValuta", "@InfoAggiuntive", "@Nota",
                                         "@OriginalTimeStampCol", "@TimeStampCol"}
-    SPParams.ParamValues = New Object() {Item.ID, Item.IDFornitore, CShort(Item.CodTipo).ToString("D"), Item.Data, Item.IDContoCorrente, Item.NumeroAssegno,
+    SPParams.ParamValues = New Object() {Item.ID, Item.IDFornitore, Item.CodTipo.ToString("D"), Item.Data, Item.IDContoCorrente, Item.NumeroAssegno,
                                          Item.CROBonifico, Item.DataValuta,
                                          Item.InfoAggiuntive, Item.Nota, Item.TimeStamp, Nothing}
     Me._MSSqlServer.ExecStoredProcedure(SPParams,  Me._DBConn, MSSqlServer.ReturnValueType.ReturnValue,  360)
